@@ -433,10 +433,6 @@ Public Class FileCopy
                     MappingTableDirs.Add(a)
                     SourceDirs.Rows.Remove(s)
                     TargetDirs.Rows.Remove(d)
-                    If Not ChangeProgress Is Nothing Then
-                        Current += 2
-                        ChangeProgress((Current / Total), Nothing)
-                    End If
                 End If
             Loop
         End If
@@ -775,7 +771,6 @@ Public Class FileCopy
     ''' </summary>
     Public Sub Apply(ByVal PostCopyCmds As String(), ByRef Output As String, Optional ChangeProgress As ProgressEventHandler = Nothing)
         Try
-            If Not Directory.Exists(FileNameHandle.GetFileDirectory(LogPath)) Then Directory.CreateDirectory(FileNameHandle.GetFileDirectory(LogPath))
             LogOpen(True)
 
             LogWriteLine("----------------")
@@ -941,6 +936,7 @@ Public Class FileCopy
         ' source's relative path (its name case and folder) and the source's creation time.
         If CreateTimeAndCharCaseHandling = CreateTimeAndCharCaseHandlingOption.Source OrElse (CreateTimeAndCharCaseHandling = CreateTimeAndCharCaseHandlingOption.Earlier AndAlso SourceCreateTime < TargetCreateTime) Then
             NewTargetPath = FileNameHandle.GetPath(TargetDir, SourcePath) '标准路径
+            If Not Directory.Exists(FileNameHandle.GetFileDirectory(NewTargetPath)) Then Directory.CreateDirectory(FileNameHandle.GetFileDirectory(NewTargetPath))
             File.Move(FileNameHandle.GetPath(TargetDir, TargetPath), NewTargetPath)
 
             Dim fa As FileAttributes = File.GetAttributes(NewTargetPath)
