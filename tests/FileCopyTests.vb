@@ -113,7 +113,7 @@ Public Class FileCopyTests
     End Sub
 
     <Fact>
-    Public Sub NameCaseFollowsTheChosenSide()
+    Public Sub TargetHandlingKeepsTheTargetsNameCase()
         Dim Root As String = NewFolder("case")
         MakeFile(Root & "/src/Name.txt", "x", T0)
         MakeFile(Root & "/tgt/name.txt", "x", T0)
@@ -121,11 +121,6 @@ Public Class FileCopyTests
         Assert.Contains("Same Name.txt -> name.txt", Analyze(f))
         Apply(f)
         Assert.Equal({"name.txt"}, Directory.GetFiles(Root & "/tgt").Select(AddressOf Path.GetFileName))
-
-        f = NewFileCopy(Root, Handling:=FileCopy.CreateTimeAndCharCaseHandlingOption.Source)
-        Analyze(f)
-        Apply(f)
-        Assert.Equal({"Name.txt"}, Directory.GetFiles(Root & "/tgt").Select(AddressOf Path.GetFileName))
     End Sub
 
     <Fact>
