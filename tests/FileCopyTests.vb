@@ -23,6 +23,21 @@ Public Class FileCopyTests
     End Sub
 
     <Fact>
+    Public Sub CopyNewChargesEveryCopyToTheNewFolder()
+        Dim Root As String = NewFolder("copynew")
+        MakePlanFolders(Root)
+        Dim f As FileCopy = NewFileCopy(Root)
+        f.DifferentFileHandling = FileCopy.DifferentFileHandlingOption.CopyNew
+        Dim Output As String = Nothing
+        f.AnalyzeFeasibility(New String() {}, Output)
+        Assert.True(Directory.Exists(Root & "/new"))
+        Assert.False(Directory.Exists(Root & "/bak"))
+        Assert.Contains("目标文件新增空间占用：0B", Output)
+        Assert.Contains("新增文件新增空间占用：", Output)
+        Assert.DoesNotContain("备份", Output)
+    End Sub
+
+    <Fact>
     Public Sub AnalysisRefusesAnEmptyOrMissingSourceFolder()
         Dim Root As String = NewFolder("nosource")
         Dim f As FileCopy = NewFileCopy(Root)
