@@ -31,8 +31,9 @@ Public Class FileCopy
     End Enum
 
     ''' <summary>
-    ''' Backup moves replaced and deleted targets aside. CopyNew is sized against NewDir in the
-    ''' space report.
+    ''' Backup moves replaced and deleted targets aside. CopyNew leaves the target as it is and
+    ''' copies refreshed, reverted and created files into NewDir, so it is sized against NewDir in
+    ''' the space report.
     ''' </summary>
     Enum DifferentFileHandlingOption
         Backup = 0
@@ -873,27 +874,28 @@ Public Class FileCopy
             Case ActionTypeEnum.Refresh
                 LogWrite("Refresh {0} -> {1}", a.Source.Path, a.Target.Path)
                 ' The old target is moved aside first, so File.Copy, which does not overwrite,
-                ' can place the new copy at the same path.
+                ' can place the new copy at the same path. CopyNew leaves the target as it is
+                ' and copies the source into NewDir under the source's relative path.
                 RemoveAndBackup(a.Target.Path, a.ActionType)
-                NewTargetPath = FileNameHandle.GetPath(TargetDir, a.Target.Path)
+                NewTargetPath = If(DifferentFileHandling = DifferentFileHandlingOption.CopyNew, FileNameHandle.GetPath(NewDir, a.Source.Path), FileNameHandle.GetPath(TargetDir, a.Target.Path))
                 If Not Directory.Exists(FileNameHandle.GetFileDirectory(NewTargetPath)) Then Directory.CreateDirectory(FileNameHandle.GetFileDirectory(NewTargetPath))
                 File.Copy(FileNameHandle.GetPath(SourceDir, a.Source.Path), NewTargetPath)
                 ' The copy is a new file with a fresh creation time. This call renames it and
                 ' sets the creation time from the source or the old target.
-                SetTimeNameAndMove(a.Source.Path, a.Target.Path, SourceCreationTimeUtc, TargetCreationTimeUtc)
+                If DifferentFileHandling = DifferentFileHandlingOption.Backup Then SetTimeNameAndMove(a.Source.Path, a.Target.Path, SourceCreationTimeUtc, TargetCreationTimeUtc)
             Case ActionTypeEnum.Revert
                 LogWrite("Revert {0} -> {1}", a.Source.Path, a.Target.Path)
                 RemoveAndBackup(a.Target.Path, a.ActionType)
-                NewTargetPath = FileNameHandle.GetPath(TargetDir, a.Target.Path)
+                NewTargetPath = If(DifferentFileHandling = DifferentFileHandlingOption.CopyNew, FileNameHandle.GetPath(NewDir, a.Source.Path), FileNameHandle.GetPath(TargetDir, a.Target.Path))
                 If Not Directory.Exists(FileNameHandle.GetFileDirectory(NewTargetPath)) Then Directory.CreateDirectory(FileNameHandle.GetFileDirectory(NewTargetPath))
                 File.Copy(FileNameHandle.GetPath(SourceDir, a.Source.Path), NewTargetPath)
-                SetTimeNameAndMove(a.Source.Path, a.Target.Path, SourceCreationTimeUtc, TargetCreationTimeUtc)
+                If DifferentFileHandling = DifferentFileHandlingOption.Backup Then SetTimeNameAndMove(a.Source.Path, a.Target.Path, SourceCreationTimeUtc, TargetCreationTimeUtc)
             Case ActionTypeEnum.Delete
                 LogWrite("Delete NULL -> {0}", a.Target.Path)
                 RemoveAndBackup(a.Target.Path, a.ActionType)
             Case ActionTypeEnum.Create
                 LogWrite("Create {0} -> NULL", a.Source.Path)
-                NewTargetPath = FileNameHandle.GetPath(TargetDir, a.Source.Path)
+                NewTargetPath = FileNameHandle.GetPath(If(DifferentFileHandling = DifferentFileHandlingOption.CopyNew, NewDir, TargetDir), a.Source.Path)
                 If Not Directory.Exists(FileNameHandle.GetFileDirectory(NewTargetPath)) Then Directory.CreateDirectory(FileNameHandle.GetFileDirectory(NewTargetPath))
                 File.Copy(FileNameHandle.GetPath(SourceDir, a.Source.Path), NewTargetPath)
                 Dim fa As FileAttributes = File.GetAttributes(NewTargetPath)
@@ -974,9 +976,10 @@ Public Class FileCopy
     ''' <summary>
     ''' Refresh and Delete move the target to BackupDir, and Revert moves it to ExceptionalDir,
     ''' keeping the relative path. A file already at that spot is sent to the Recycle Bin first
-    ''' so the move does not fail. Other action types do nothing.
+    ''' so the move does not fail. Other action types, and CopyNew, do nothing.
     ''' </summary>
     Protected Sub RemoveAndBackup(ByVal TargetPath As String, ByVal Type As ActionTypeEnum)
+        If DifferentFileHandling = DifferentFileHandlingOption.CopyNew Then Exit Sub
 
         Select Case Type
             Case ActionTypeEnum.Refresh, ActionTypeEnum.Delete
@@ -1002,6 +1005,7 @@ Public Class FileCopy
                 SetTimeNameAndMoveDir(a.Source.Path, a.Target.Path, SourceCreationTimeUtc, TargetCreationTimeUtc)
             Case ActionTypeEnum.Delete
                 LogWrite("Delete NULL -> {0}", a.Target.Path)
+                If DifferentFileHandling = DifferentFileHandlingOption.CopyNew Then Exit Select
                 ' The backup gets a matching empty directory carrying the target's creation
                 ' time.
                 If Not Directory.Exists(FileNameHandle.GetPath(BackupDir, a.Target.Path)) Then Directory.CreateDirectory(FileNameHandle.GetPath(BackupDir, a.Target.Path))
@@ -1015,9 +1019,10 @@ Public Class FileCopy
             Case ActionTypeEnum.Create
                 LogWrite("Create {0} -> NULL", a.Source.Path)
                 ' The directory may already exist if a file copy created it. Its creation time
-                ' is still set from the source.
-                If Not Directory.Exists(FileNameHandle.GetPath(TargetDir, a.Source.Path)) Then Directory.CreateDirectory(FileNameHandle.GetPath(TargetDir, a.Source.Path))
-                Directory.SetCreationTimeUtc(FileNameHandle.GetPath(TargetDir, a.Source.Path), SourceCreationTimeUtc)
+                ' is still set from the source. CopyNew creates it in NewDir.
+                Dim NewPath As String = FileNameHandle.GetPath(If(DifferentFileHandling = DifferentFileHandlingOption.CopyNew, NewDir, TargetDir), a.Source.Path)
+                If Not Directory.Exists(NewPath) Then Directory.CreateDirectory(NewPath)
+                Directory.SetCreationTimeUtc(NewPath, SourceCreationTimeUtc)
         End Select
 
         LogWriteLine(" !OK")

@@ -23,7 +23,7 @@ Public Class FileCopyTests
     End Sub
 
     <Fact>
-    Public Sub CopyNewChargesEveryCopyToTheNewFolder()
+    Public Sub CopyNewChargesAndCopiesEveryChangeToTheNewFolder()
         Dim Root As String = NewFolder("copynew")
         MakePlanFolders(Root)
         Dim f As FileCopy = NewFileCopy(Root)
@@ -35,6 +35,16 @@ Public Class FileCopyTests
         Assert.Contains("目标文件新增空间占用：0B", Output)
         Assert.Contains("新增文件新增空间占用：", Output)
         Assert.DoesNotContain("备份", Output)
+
+        ' The target stays as it is, and the source of each refreshed, reverted or created file
+        ' is copied into the new folder.
+        Apply(f)
+        Assert.Equal("new source", File.ReadAllText(Root & "/new/refresh.txt"))
+        Assert.Equal("old source", File.ReadAllText(Root & "/new/revert.txt"))
+        Assert.Equal("new", File.ReadAllText(Root & "/new/sub/new.txt"))
+        Assert.Equal({"gone.txt", "refresh.txt", "revert.txt", "same.txt"}, Directory.GetFiles(Root & "/tgt").Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+        Assert.True(Directory.Exists(Root & "/tgt/olddir"))
+        Assert.False(Directory.Exists(Root & "/tgt/sub") OrElse Directory.Exists(Root & "/bak"))
     End Sub
 
     <Fact>
