@@ -94,7 +94,7 @@ Public Class FileCopy
 
     Public Sub LogOpen(ByVal Append As Boolean)
         If LogPath = "" Then Exit Sub
-        If Not Directory.Exists(FileNameHandle.GetFileDirectory(LogPath)) Then Directory.CreateDirectory(FileNameHandle.GetFileDirectory(LogPath))
+        If FileNameHandle.GetFileDirectory(LogPath) <> "" AndAlso Not Directory.Exists(FileNameHandle.GetFileDirectory(LogPath)) Then Directory.CreateDirectory(FileNameHandle.GetFileDirectory(LogPath))
         LogFile = New StreamWriter(LogPath, Append, Encoding.Default)
     End Sub
 
@@ -134,6 +134,7 @@ Public Class FileCopy
 
     Public Sub LogClose()
         If Not LogFile Is Nothing Then LogFile.Close()
+        LogFile = Nothing
     End Sub
 #End Region
 

@@ -93,14 +93,18 @@ Public Class FileCopyTests
     End Sub
 
     <Fact>
-    Public Sub ApplyRunsWithoutALogPath()
+    Public Sub ApplyRunsWithoutALogPathAndAnalysisWithABareLogFileName()
         Dim Root As String = NewFolder("nolog")
         MakePlanFolders(Root)
-        Dim f As FileCopy = NewFileCopy(Root, LogPath:="")
-        Dim Output As String = Nothing
-        f.AnalyzeFeasibility(New String() {}, Output)
+        Dim f As FileCopy = NewFileCopy(Root)
+        Analyze(f)
+        ' The analysis closed its log, so a run with the path cleared writes to none.
+        f.LogPath = ""
         Apply(f)
         Assert.Equal("new", File.ReadAllText(Root & "/tgt/sub/new.txt"))
+        ' A bare name is a log in the current folder.
+        f.LogPath = "nolog.txt"
+        Assert.Contains("Same sub/new.txt -> sub/new.txt", Analyze(f))
     End Sub
 
     <Fact>
