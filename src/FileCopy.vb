@@ -546,7 +546,7 @@ Public Class FileCopy
             Using fs As New FileStream(FileNameHandle.GetPath(SourceDir, CStr(Source("Path"))), FileMode.Open, FileAccess.Read, FileShare.Read), ft As New FileStream(FileNameHandle.GetPath(TargetDir, CStr(Target("Path"))), FileMode.Open, FileAccess.Read, FileShare.Read)
                 ' Both lengths are already equal here, so reading fs.Length bytes from each
                 ' stream stays within both files.
-                For i As Integer = 0 To fs.Length - 1
+                For i As Long = 0 To fs.Length - 1
                     If fs.ReadByte <> ft.ReadByte Then Return False
                 Next
             End Using

@@ -188,8 +188,18 @@ Public Class FileCopyTests
         Assert.Contains("Revert early.txt -> early.txt", Log)
         Assert.Contains("Same late.txt -> late.txt", Log)
 
+        ' Past 2 GB the whole-file count no longer fits an Integer. The sparse pair differs in
+        ' its first byte.
+        For Each Side As String In {"src", "tgt"}
+            Using fs As New FileStream(Root & "/" & Side & "/big.bin", FileMode.Create)
+                fs.WriteByte(If(Side = "src", 1, 2))
+                fs.SetLength(2147483649L)
+            End Using
+            File.SetLastWriteTimeUtc(Root & "/" & Side & "/big.bin", T0)
+        Next
         Log = Analyze(NewFileCopy(Root, FileCopy.SameFileIdentifierOption.FullFile Or FileCopy.SameFileIdentifierOption.Path))
         Assert.Contains("Revert late.txt -> late.txt", Log)
+        Assert.Contains("Revert big.bin -> big.bin", Log)
     End Sub
 
     <Fact>
