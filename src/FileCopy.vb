@@ -1068,11 +1068,11 @@ Public Class FileCopy
         ' echo is off while the folder variables are set, then turned on so each user command
         ' is echoed into the captured output.
         sb.AppendLine("@echo off")
-        sb.AppendLine("@set SrcDir=" & SourceDir)
-        sb.AppendLine("@set TarDir=" & TargetDir)
-        sb.AppendLine("@set NewDir=" & NewDir)
-        sb.AppendLine("@set BakDir=" & BackupDir)
-        sb.AppendLine("@set ExcDir=" & ExceptionalDir)
+        sb.AppendLine("@set ""SrcDir=" & SourceDir & """")
+        sb.AppendLine("@set ""TarDir=" & TargetDir & """")
+        sb.AppendLine("@set ""NewDir=" & NewDir & """")
+        sb.AppendLine("@set ""BakDir=" & BackupDir & """")
+        sb.AppendLine("@set ""ExcDir=" & ExceptionalDir & """")
         sb.AppendLine("@echo on")
         For Each ss As String In Cmds
             sb.AppendLine(ss)
