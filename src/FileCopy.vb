@@ -1107,8 +1107,8 @@ Public Class FileCopy
     ''' wait.
     ''' </summary>
     Public Shared Sub Delay(ByVal DelaySeconds As Double)
-        Dim start As Double = DateAndTime.Timer
-        Do While DateAndTime.Timer - start < DelaySeconds
+        Dim start As Stopwatch = Stopwatch.StartNew
+        Do While start.Elapsed.TotalSeconds < DelaySeconds
             Windows.Forms.Application.DoEvents()
         Loop
     End Sub
