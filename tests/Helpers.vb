@@ -26,11 +26,10 @@ Module Helpers
         File.SetLastWriteTimeUtc(FileName, WriteTimeUtc)
     End Sub
 
-    Function NewFileCopy(ByVal Root As String, Optional ByVal Identifier As FileCopy.SameFileIdentifierOption = 0, Optional ByVal Handling As FileCopy.CreateTimeAndCharCaseHandlingOption = FileCopy.CreateTimeAndCharCaseHandlingOption.Earlier, Optional ByVal PreserveDeleted As Boolean = False, Optional ByVal LogPath As String = "/log/log.txt", Optional ByVal Filters As String() = Nothing) As FileCopy
+    Function NewFileCopy(ByVal Root As String, Optional ByVal Identifier As FileCopy.SameFileIdentifierOption = 0, Optional ByVal Handling As FileCopy.CreateTimeAndCharCaseHandlingOption = FileCopy.CreateTimeAndCharCaseHandlingOption.Earlier, Optional ByVal PreserveDeleted As Boolean = False, Optional ByVal Filters As String() = Nothing) As FileCopy
         Dim f As New FileCopy
         f.SetFileCopyOption(Identifier, Handling, FileCopy.DifferentFileHandlingOption.Backup, PreserveDeleted)
-        If LogPath <> "" Then LogPath = Root & LogPath
-        f.SetFileCopyParameter(Root & "/src", Root & "/tgt", Root & "/new", Root & "/bak", Root & "/exc", LogPath, If(Filters, New String() {}))
+        f.SetFileCopyParameter(Root & "/src", Root & "/tgt", Root & "/new", Root & "/bak", Root & "/exc", Root & "/log/log.txt", If(Filters, New String() {}))
         Return f
     End Function
 
