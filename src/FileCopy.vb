@@ -737,14 +737,10 @@ Public Class FileCopy
         Dim DrivePath As String
         DrivePath = Char.ToLower(Drive) & ":\"
 
-        Dim TCINT As Integer
-        TCINT = GetDiskFreeSpace(DrivePath, SectorsPerCluster, BytesPerSector, NumberOfFreeClusters, TotalNumberOfClusters)
+        GetDiskFreeSpace(DrivePath, SectorsPerCluster, BytesPerSector, NumberOfFreeClusters, TotalNumberOfClusters)
 
-        Dim TCLNG As Long
         ' Example: 8 sectors × 512 bytes gives a 4096-byte cluster.
-        TCLNG = SectorsPerCluster * BytesPerSector
-
-        Return TCLNG
+        Return SectorsPerCluster * BytesPerSector
     End Function
 
     Public Function GetSizeOnDisk(ByVal Length As Long, ByVal ClusterSize As Long) As Long
@@ -763,7 +759,7 @@ Public Class FileCopy
         Return Math.Round(i / 1099511627776, 2) & "TB"
     End Function
 
-    Private Declare Function GetDiskFreeSpace Lib "kernel32" Alias "GetDiskFreeSpaceA" (ByVal lpRootPathName As String, ByRef lpSectorsPerCluster As Integer, ByRef lpBytesPerSector As Integer, ByRef lpNumberOfFreeClusters As Integer, ByRef lpTtoalNumberOfClusters As Integer) As Integer
+    Private Declare Function GetDiskFreeSpace Lib "kernel32" Alias "GetDiskFreeSpaceA" (ByVal lpRootPathName As String, ByRef lpSectorsPerCluster As Integer, ByRef lpBytesPerSector As Integer, ByRef lpNumberOfFreeClusters As Integer, ByRef lpTotalNumberOfClusters As Integer) As Integer
 #End Region
 
 #Region "Apply"
