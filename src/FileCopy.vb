@@ -927,8 +927,6 @@ Public Class FileCopy
     End Sub
 
     Protected Sub SetTimeNameAndMove(ByVal SourcePath As String, ByVal TargetPath As String, ByVal SourceCreateTime As Date, ByVal TargetCreateTime As Date, Optional ByVal Same As Boolean = False)
-        Dim OriginalSourcePath As String = FileNameHandle.GetPath(SourceDir, SourcePath)
-
         Dim NewTargetPath As String = Nothing
 
         ' With Source, or with Earlier when the source was created first, the target takes the
@@ -1026,8 +1024,6 @@ Public Class FileCopy
     End Sub
 
     Protected Sub SetTimeNameAndMoveDir(ByVal SourcePath As String, ByVal TargetPath As String, ByVal SourceCreateTime As Date, ByVal TargetCreateTime As Date)
-        Dim OriginalSourcePath As String = FileNameHandle.GetPath(SourceDir, SourcePath)
-
         Dim NewTargetPath As String = Nothing
 
         ' Only the creation time is adjusted here, and only when the source's time wins.
