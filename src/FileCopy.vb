@@ -43,10 +43,9 @@ Public Class FileCopy
 
 #Region "Variables"
     ''' <summary>
-    ''' 3 × 10,000,000 ticks of 100 ns is 3 seconds. This is the write-time tolerance used when
-    ''' CorrectWriteTimeOffsetIn2s is set.
+    ''' The write-time tolerance used when CorrectWriteTimeOffsetIn2s is set.
     ''' </summary>
-    Private Shared TimeSpan3s As New TimeSpan(3 * 10000000)
+    Private Shared TimeSpan3s As New TimeSpan(3 * TimeSpan.TicksPerSecond)
 #End Region
 
 #Region "Properties and Members"
