@@ -7,14 +7,14 @@ Public Class Surface
     Private Title As String
 
 #Region "Get INI"
-    Private Sub FileCopier_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub Surface_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         LoadOpt()
         ' The form caption is kept so error boxes can use it as their title.
         Title = Me.Text
         Label_ProgressBarStatus.Text = ""
     End Sub
 
-    Private Sub FileCopier_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub Surface_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Opt is created in Load, so saving here relies on Load having run.
         SaveOpt()
     End Sub
@@ -316,7 +316,7 @@ Public Class Surface
     ''' Only the button becoming checked acts, and the CopyNew handler sets the opposite state. The
     ''' designer's initial enabled states match Backup being checked.
     ''' </summary>
-    Private Sub RadioButton4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton_DifferentFileHandling_Backup.CheckedChanged
+    Private Sub RadioButton_DifferentFileHandling_Backup_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton_DifferentFileHandling_Backup.CheckedChanged
         If RadioButton_DifferentFileHandling_Backup.Checked Then
             TextBox_NewDir.Enabled = False
             Button3.Enabled = False
@@ -329,7 +329,7 @@ Public Class Surface
     End Sub
 
 
-    Private Sub RadioButton5_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton_DifferentFileHandling_CopyNew.CheckedChanged
+    Private Sub RadioButton_DifferentFileHandling_CopyNew_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton_DifferentFileHandling_CopyNew.CheckedChanged
         If RadioButton_DifferentFileHandling_CopyNew.Checked Then
             TextBox_NewDir.Enabled = True
             Button3.Enabled = True
